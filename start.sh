@@ -36,7 +36,7 @@ http {
 }
 EOF
 
-MONO_IOMAP=all fastcgi-mono-server4 /applications=/:"$root" /socket=tcp:127.0.0.1:$fcgi_port > "$run/logs/fastcgi.log" 2>&1 &
+fastcgi-mono-server4 /applications=/:"$root" /socket=tcp:127.0.0.1:$fcgi_port > "$run/logs/fastcgi.log" 2>&1 &
 fastcgi=$!
 trap 'kill $fastcgi 2>/dev/null' EXIT
 echo "Serving http://127.0.0.1:$port/ (Ctrl-C stops)"

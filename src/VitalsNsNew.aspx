@@ -10,6 +10,7 @@
         td.VTN_DBP .sbp, td.VTC_BOWELWASH .yn { display: inline; }
         td.VTC_BOWELWASH .main { display: none; }
         small { color: #666; }
+        pre { white-space: pre-wrap; }
     </style>
 </head>
 <body>
