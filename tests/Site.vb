@@ -21,15 +21,15 @@ Public Module Site
         Sql("INSERT INTO VITALS_RANGE (AGE_FROM, AGE_TO, TEMP_NORM_MIN, TEMP_NORM_MAX, TEMP_PANIC_MIN, TEMP_PANIC_MAX, PULSE_NORM_MIN, PULSE_NORM_MAX, PULSE_PANIC_MIN, PULSE_PANIC_MAX, SBP_NORM_MIN, SBP_NORM_MAX, SBP_PANIC_MIN, SBP_PANIC_MAX, DBP_NORM_MIN, DBP_NORM_MAX, DBP_PANIC_MIN, DBP_PANIC_MAX) VALUES (18, 120, 36.1, 37.2, 35, 40, 60, 100, 40, 140, 90, 120, 70, 180, 60, 80, 40, 110)")
     End Sub
 
-    Public Sub Sql(ByVal text As String, ByVal ParamArray values As Object())
+    Public Function Sql(ByVal text As String, ByVal ParamArray values As Object()) As Object
         Using con As New SqliteConnection("Data Source=" & Environment.GetEnvironmentVariable("VITALS_DB")), cmd As New SqliteCommand(text, con)
             For i As Integer = 0 To values.Length - 1
                 cmd.Parameters.AddWithValue("@p" & i, values(i))
             Next
             con.Open()
-            cmd.ExecuteNonQuery()
+            Return cmd.ExecuteScalar()
         End Using
-    End Sub
+    End Function
 
     Public Function NewPatient() As String
         Dim ipNo As String = "IP" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -89,11 +89,7 @@ Public Module Site
     End Function
 
     Public Function LastSlno(ByVal ipNo As String) As String
-        Using con As New SqliteConnection("Data Source=" & Environment.GetEnvironmentVariable("VITALS_DB")), cmd As New SqliteCommand("SELECT MAX(VT_SLNO) FROM IP_VITALS WHERE IPNO = @p0", con)
-            cmd.Parameters.AddWithValue("@p0", ipNo)
-            con.Open()
-            Return cmd.ExecuteScalar().ToString()
-        End Using
+        Return Sql("SELECT MAX(VT_SLNO) FROM IP_VITALS WHERE IPNO = @p0", ipNo).ToString()
     End Function
 End Module
 
