@@ -13,8 +13,8 @@ dotnet build "$top/src/App.vbproj" -nologo -v q
 [ -f "$root/App_Data/Vitals.db" ] || sqlite3 "$root/App_Data/Vitals.db" < "$root/App_Data/Schema.sql"
 
 mkdir -p "$run/logs" "$run/tmp/body" "$run/tmp/fastcgi"
-chmod -R a+rwx "$run/tmp"
 cat > "$run/nginx.conf" <<EOF
+user $(id -un) $(id -gn);
 worker_processes 1;
 pid $run/nginx.pid;
 error_log $run/logs/error.log;
