@@ -650,7 +650,7 @@ Public Class NS_VitalsNsNew
         FillVitalsSeperateDivision()
         hdnChanged.Value = 0
     End Sub
-    <System.Web.Services.WebMethod()>
+    <System.Web.Services.WebMethod(EnableSession:=True)>
     Public Shared Function GetSaved(paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
         Dim _dictReturn As New Dictionary(Of String, String)
         Dim _nmInfoDto As New Cylaza.Sysatro.CAS.Core.VitalsDto
@@ -698,7 +698,8 @@ Public Class NS_VitalsNsNew
             _nmInfoDto.DataFrom = paramData("_ReqFrom").Trim().ToString()
             _nmInfoDto.IpNo = paramData("_Ipno").Trim().ToString()
             _nmInfoDto.DoCode = paramData("_DoCode").Trim().ToString()
-            _nmInfoDto.UserCode = paramData("_UsCode").Trim().ToString()
+            _nmInfoDto.UserCode = Convert.ToString(System.Web.HttpContext.Current.Session("UserCode"))
+            If _nmInfoDto.UserCode = "" Then Throw (New Exception("Session has expired"))
             _nmInfoDto.MultiHospitalCode = paramData("_MhCode").Trim().ToString()
             _nmInfoDto.sZeroValue = paramData("zerovalue")
 
@@ -723,13 +724,14 @@ Public Class NS_VitalsNsNew
             Return _dictReturn
         End Try
     End Function
-    <System.Web.Services.WebMethod()>
+    <System.Web.Services.WebMethod(EnableSession:=True)>
     Public Shared Function FetchDataAsPerVtSlno(paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
         Dim _dictReturn As New Dictionary(Of String, String)
         Dim _IpVitalBll As New Cylaza.Sysatro.CAS.Domain.IPVitalSignsBLL
         Dim _genFun As New GenFunction
         Dim _dtIPVitals As New DataTable
         Try
+            If Convert.ToString(System.Web.HttpContext.Current.Session("UserCode")) = "" Then Throw (New Exception("Session has expired"))
             Dim _VitalsSlno As String = paramData("_VtSlno").Trim()
             Dim _Ipno As String = paramData("_IpNo").Trim()
             Dim _MultiHospCode As String = paramData("_MhCode").Trim()
@@ -763,13 +765,14 @@ Public Class NS_VitalsNsNew
             Return _dictReturn
         End Try
     End Function
-    <System.Web.Services.WebMethod()>
+    <System.Web.Services.WebMethod(EnableSession:=True)>
     Public Shared Function LoadTPRChart(paramData As Dictionary(Of String, String)) As String
         Dim _IpVitalBll As New Cylaza.Sysatro.CAS.Domain.IPVitalSignsBLL
         Dim _dtIPVitals As New DataTable
         Dim _strVitalsChart As New Text.StringBuilder
         Dim _genFun As New GenFunction
         Try
+            If Convert.ToString(System.Web.HttpContext.Current.Session("UserCode")) = "" Then Throw (New Exception("Session has expired"))
             Dim _stTemperature As String = ""
             Dim _stPulse As String = ""
             Dim _stRespiration As String = ""

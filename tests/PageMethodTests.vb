@@ -1,3 +1,4 @@
+Imports System.Net.Http
 Imports Xunit
 
 ' The page methods, called as the page's script calls them.
@@ -6,7 +7,9 @@ Public Class PageMethodTests
     <Fact>
     Public Sub SavedReadingSetAppearsOnTheSheet()
         Dim ipNo As String = NewPatient()
-        Assert.Equal("1", Save(ipNo, "VTN_PULSE=84", "VTN_RESPIRATION=18"))
+        Assert.Equal("1", Save(ipNo, "VTN_PULSE=84", "VTN_RESPIRATION=18", "_UsCode=U2"))
+        Assert.Equal("U1", Sql("SELECT USC_CODE FROM IP_VITALS WHERE VT_SLNO = @p0", LastSlno(ipNo)))
+        Assert.Equal("Session has expired", Save(New HttpClient, ipNo, "VTN_PULSE=90"))
         Dim rows As List(Of SheetRow) = OpenSheet(ipNo, NewDoctor("Pulse", "Respiration"))
         Assert.Equal("84", SheetRow.Find(rows, "VTN_PULSE").Cells(0))
         Assert.Equal("18", SheetRow.Find(rows, "VTN_RESPIRATION").Cells(0))
@@ -47,6 +50,7 @@ Public Class PageMethodTests
         Assert.Equal({"1", "120", "80", "Y", ""}, {answer("STATUS"), answer("VTN_SBP"), answer("VTN_DBP"), answer("VTC_BOWELWASH"), answer("VTN_PULSE")})
         Dim other As Object = CallPage("FetchDataAsPerVtSlno", New Dictionary(Of String, String) From {{"_VtSlno", slno}, {"_IpNo", NewPatient()}, {"_MhCode", "H1"}})
         Assert.Empty(other)
+        Assert.Equal("Failed To Fetch Data !", CallPage("FetchDataAsPerVtSlno", New Dictionary(Of String, String) From {{"_VtSlno", slno}, {"_IpNo", ipNo}, {"_MhCode", "H1"}}, New HttpClient)("STATUS"))
     End Sub
 
     <Fact>
@@ -63,9 +67,11 @@ Public Class PageMethodTests
         Save(ipNo, "_VitalDate=" & HoursAgo(72), "VTN_PULSE=70", "VTN_SPO2=90")
         Save(ipNo, "_VitalDate=" & HoursAgo(24), "VTN_PULSE=80", "VTN_SPO2=95")
         Save(ipNo, "VTN_TEMPRATURE=37")
-        Dim chart As String = CallPage("LoadTPRChart", New Dictionary(Of String, String) From {{"_VitalNameColumn", "VTN_PULSE,VTN_SPO2,"}, {"_FromDate", HoursAgo(48, "dd/MM/yyyy")}, {"_ToDate", HoursAgo(0, "dd/MM/yyyy")}, {"_Ipno", ipNo}, {"_MhCode", "H1"}, {"_DataFrom", "N"}})
+        Dim request As New Dictionary(Of String, String) From {{"_VitalNameColumn", "VTN_PULSE,VTN_SPO2,"}, {"_FromDate", HoursAgo(48, "dd/MM/yyyy")}, {"_ToDate", HoursAgo(0, "dd/MM/yyyy")}, {"_Ipno", ipNo}, {"_MhCode", "H1"}, {"_DataFrom", "N"}}
+        Dim chart As String = CallPage("LoadTPRChart", request)
         Assert.Equal(1, Text.RegularExpressions.Regex.Matches(chart, "<category ").Count)
         Assert.Contains("<dataset seriesName='Pulse(/min)' color='CC0000'><set value='80' /> </dataset><dataset seriesName='SpO₂(%)' color='FFCC66'><set value='95' /> </dataset></chart>", chart)
+        Assert.Null(CallPage("LoadTPRChart", request, New HttpClient))
     End Sub
 
 End Class

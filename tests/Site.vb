@@ -15,10 +15,13 @@ Public Module Site
     Public ReadOnly VitalColumns As String() = {"VTN_TEMPRATURE", "VTN_PULSE", "VTN_RESPIRATION", "VTN_SBP", "VTN_DBP", "VTN_WEIGHT", "VTN_HEIGHT", "VTN_BMI", "VTN_SPO2", "VTN_AO2SN", "VTN_PCO2", "VTN_BO2", "VTN_CVP", "VTN_PH", "VTN_FHS", "VTN_HC", "VTN_APGAR", "VTN_ABDOMGIRTH", "VTC_BOWELWASH"}
     Private ReadOnly BaseUrl As String = Environment.GetEnvironmentVariable("VITALS_URL")
     Private ReadOnly Json As New JavaScriptSerializer
+    Private ReadOnly SignedIn As HttpClient = NewBrowser()
 
+    ' Signs SignedIn in as U1 by opening a sheet, as the page's script runs in a signed-in browser.
     Sub New()
         Sql("INSERT INTO USERS VALUES ('U1', 'Nurse Asha')")
         Sql("INSERT INTO VITALS_RANGE (AGE_FROM, AGE_TO, TEMP_NORM_MIN, TEMP_NORM_MAX, TEMP_PANIC_MIN, TEMP_PANIC_MAX, PULSE_NORM_MIN, PULSE_NORM_MAX, PULSE_PANIC_MIN, PULSE_PANIC_MAX, SBP_NORM_MIN, SBP_NORM_MAX, SBP_PANIC_MIN, SBP_PANIC_MAX, DBP_NORM_MIN, DBP_NORM_MAX, DBP_PANIC_MIN, DBP_PANIC_MAX) VALUES (18, 120, 36.1, 37.2, 35, 40, 60, 100, 40, 140, 90, 120, 70, 180, 60, 80, 40, 110)")
+        SignedIn.GetStringAsync(SheetUrl(NewPatient(), NewDoctor())).Wait()
     End Sub
 
     Public Function Sql(ByVal text As String, ByVal ParamArray values As Object()) As Object
@@ -62,17 +65,20 @@ Public Module Site
         End Using
     End Function
 
-    Public Function CallPage(ByVal method As String, ByVal data As Dictionary(Of String, String)) As Object
-        Using client As New HttpClient
-            Dim body As String = Json.Serialize(New Dictionary(Of String, Object) From {{"paramData", data}})
-            Dim answer As HttpResponseMessage = client.PostAsync(BaseUrl & "VitalsNsNew.aspx/" & method, New StringContent(body, Encoding.UTF8, "application/json")).Result
-            Return Json.DeserializeObject(answer.Content.ReadAsStringAsync().Result)("d")
-        End Using
+    ' Calls a page method from the signed-in browser, or from the one given.
+    Public Function CallPage(ByVal method As String, ByVal data As Dictionary(Of String, String), Optional ByVal browser As HttpClient = Nothing) As Object
+        Dim body As String = Json.Serialize(New Dictionary(Of String, Object) From {{"paramData", data}})
+        Dim answer As HttpResponseMessage = If(browser, SignedIn).PostAsync(BaseUrl & "VitalsNsNew.aspx/" & method, New StringContent(body, Encoding.UTF8, "application/json")).Result
+        Return Json.DeserializeObject(answer.Content.ReadAsStringAsync().Result)("d")
     End Function
 
     ' Calls GetSaved with every key the page's script sends: blank vitals, a new set taken now, unless
     ' "KEY=value" pairs say otherwise. Returns the answer's STATUS.
     Public Function Save(ByVal ipNo As String, ByVal ParamArray pairs As String()) As String
+        Return Save(SignedIn, ipNo, pairs)
+    End Function
+
+    Public Function Save(ByVal browser As HttpClient, ByVal ipNo As String, ByVal ParamArray pairs As String()) As String
         Dim data As New Dictionary(Of String, String) From {{"_VitalDate", ""}, {"zerovalue", ""}, {"_ReqFrom", "N"}, {"_Ipno", ipNo}, {"_DoCode", "D0"}, {"_UsCode", "U1"}, {"_MhCode", "H1"}, {"_HospTime", "1000"}, {"_Mode", "N"}, {"_Sslno", ""}, {"VTC_VITALFROM", "NS"}}
         For Each column As String In VitalColumns
             data(column) = ""
@@ -81,7 +87,7 @@ Public Module Site
             data(pair.Split("="c)(0)) = pair.Substring(pair.IndexOf("="c) + 1)
         Next
         data("_ChkDateTimeNow") = If(data("_VitalDate") = "", "Y", "N")
-        Return CallPage("GetSaved", data)("STATUS")
+        Return CallPage("GetSaved", data, browser)("STATUS")
     End Function
 
     Public Function HoursAgo(ByVal hours As Double, Optional ByVal format As String = "dd/MM/yyyy hh:mm tt") As String
