@@ -1204,7 +1204,7 @@ Public Class NS_VitalsNsNew
                         _valDBPPanic1 = 0
                     End If
                     If (_valPanic1 = 1 Or _valDBPPanic1 = 1) Then
-                        If ((Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Or ((Val(CType(e.Item.FindControl("hdnDBPValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor))) Then
+                        If (_valPanic1 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor)))) Or (_valDBPPanic1 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnDBPValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor)))) Then
                             CType(e.Item.FindControl("tdValue1"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                         End If
                     End If
@@ -1231,7 +1231,7 @@ Public Class NS_VitalsNsNew
                         _valDBPPanic2 = 0
                     End If
                     If (_valPanic2 = 1 Or _valDBPPanic2 = 1) Then
-                        If ((Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Or ((Val(CType(e.Item.FindControl("hdnDBPValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor))) Then
+                        If (_valPanic2 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor)))) Or (_valDBPPanic2 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnDBPValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor)))) Then
                             CType(e.Item.FindControl("tdValue2"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                         End If
                     End If
@@ -1256,7 +1256,7 @@ Public Class NS_VitalsNsNew
                         _valDBPPanic3 = 0
                     End If
                     If (_valPanic3 = 1 Or _valDBPPanic3 = 1) Then
-                        If ((Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Or ((Val(CType(e.Item.FindControl("hdnDBPValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor))) Then
+                        If (_valPanic3 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor)))) Or (_valDBPPanic3 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnDBPValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor)))) Then
                             CType(e.Item.FindControl("tdValue3"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                         End If
                     End If
@@ -1282,7 +1282,7 @@ Public Class NS_VitalsNsNew
                         _valDBPPanic4 = 0
                     End If
                     If (_valPanic4 = 1 Or _valDBPPanic4 = 1) Then
-                        If ((Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Or ((Val(CType(e.Item.FindControl("hdnDBPValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor))) Then
+                        If (_valPanic4 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor)))) Or (_valDBPPanic4 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnDBPValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor)))) Then
                             CType(e.Item.FindControl("tdValue4"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                         End If
                     End If
@@ -1306,7 +1306,7 @@ Public Class NS_VitalsNsNew
                         _valDBPPanic5 = 0
                     End If
                     If (_valPanic5 = 1 Or _valDBPPanic5 = 1) Then
-                        If ((Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Or ((Val(CType(e.Item.FindControl("hdnDBPValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor))) Then
+                        If (_valPanic5 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor)))) Or (_valDBPPanic5 = 1 AndAlso ((Val(CType(e.Item.FindControl("hdnDBPValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strDBPMinColor)) Or (Val(CType(e.Item.FindControl("hdnDBPValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strDBPMaxColor)))) Then
                             CType(e.Item.FindControl("tdValue5"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                         End If
                     End If
