@@ -813,8 +813,9 @@ Public Class NS_VitalsNsNew
             Dim IsBowelWash As Boolean = False
             Dim _dtFromDate As DateTime
             Dim _dtToDate As DateTime
-            _genFun.ConvertToDate(paramData("_FromDate"), _dtFromDate, "dd/MM/yyyy")
-            _genFun.ConvertToDate(paramData("_ToDate"), _dtToDate, "dd/MM/yyyy")
+            If Not _genFun.ConvertToDate(paramData("_FromDate"), _dtFromDate, "dd/MM/yyyy") OrElse Not _genFun.ConvertToDate(paramData("_ToDate"), _dtToDate, "dd/MM/yyyy") Then
+                Throw (New Exception("Date Format is not Valid "))
+            End If
             Dim _columnList As String = paramData("_VitalNameColumn").Trim()
             _columnList = _columnList.Trim.Remove(_columnList.Length - 1)
             _dtIPVitals = _IpVitalBll.RetrieveDataForChartViewIP(paramData("_Ipno").Trim(), paramData("_MhCode").Trim(), paramData("_DataFrom").Trim(), _dtFromDate, _dtToDate)
