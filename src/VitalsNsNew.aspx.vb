@@ -42,10 +42,9 @@ Public Class NS_VitalsNsNew
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        TxtFromDate.Value = Request.Item("AdmitDate")
-        TxttoDate.Value = _genFun.GetDateString(DateTime.Now.Date, "dd/MM/yyyy")
-
         If (Not IsPostBack) Then
+            TxtFromDate.Value = Request.Item("AdmitDate")
+            TxttoDate.Value = _genFun.GetDateString(DateTime.Now.Date, "dd/MM/yyyy")
             _genFun.CheckSession()
             FillVitalsSeperateDivision()
         Else
