@@ -111,7 +111,6 @@
             data._ReqFrom = param('CallFrom', 'N');
             data._Ipno = param('IpNo');
             data._DoCode = param('DoCode');
-            data._UsCode = param('UsCode');
             data._MhCode = param('MhCode');
             data._HospTime = param('HospTime');
             data._Mode = byId('hdnMode').value || 'N';

@@ -79,7 +79,7 @@ Public Module Site
     End Function
 
     Public Function Save(ByVal browser As HttpClient, ByVal ipNo As String, ByVal ParamArray pairs As String()) As String
-        Dim data As New Dictionary(Of String, String) From {{"_VitalDate", ""}, {"zerovalue", ""}, {"_ReqFrom", "N"}, {"_Ipno", ipNo}, {"_DoCode", "D0"}, {"_UsCode", "U1"}, {"_MhCode", "H1"}, {"_HospTime", "1000"}, {"_Mode", "N"}, {"_Sslno", ""}, {"VTC_VITALFROM", "NS"}}
+        Dim data As New Dictionary(Of String, String) From {{"_VitalDate", ""}, {"zerovalue", ""}, {"_ReqFrom", "N"}, {"_Ipno", ipNo}, {"_DoCode", "D0"}, {"_MhCode", "H1"}, {"_HospTime", "1000"}, {"_Mode", "N"}, {"_Sslno", ""}, {"VTC_VITALFROM", "NS"}}
         For Each column As String In VitalColumns
             data(column) = ""
         Next
