@@ -78,16 +78,16 @@ Public Class NS_VitalsNsNew
         _displayAll = ""
         _remainingList = ""
 
-        Dim _Cashvity As String
+        Dim _vitalType As String
         DoctorDept = _doctorBll.GetDoctorDepartment(Request.Item("DoCode"), True)
         _dtDeptMapping = _vitalBLL.GetDeptVitalsMappingData(DoctorDept, False, True)
         If _dtDeptMapping.Rows.Count > 0 Then
             For im = 0 To _dtDeptMapping.Rows.Count - 1
-                _Cashvity = _dtDeptMapping.Rows(im).Item("DVC_TYPE").ToString()
+                _vitalType = _dtDeptMapping.Rows(im).Item("DVC_TYPE").ToString()
                 If im = _dtDeptMapping.Rows.Count - 1 Then
-                    _displayAll = _displayAll & _Cashvity
+                    _displayAll = _displayAll & _vitalType
                 Else
-                    _displayAll = _displayAll & _Cashvity & ","
+                    _displayAll = _displayAll & _vitalType & ","
                 End If
             Next
             _displayAll = GetReplacedColumnName(_displayAll) & ","
