@@ -446,12 +446,10 @@ Public Class NS_VitalsNsNew
         _dt.Columns.Add("NORMALMAX2")
         _dt.Columns.Add("UNIT2")
 
-        Dim TempMinPanic As Double
-        Dim TempMaxPanic As Double
-        Dim TempMinPanic1 As Double
-        Dim TempMaxPanic1 As Double
-        Dim TempMinPanic2 As Double
-        Dim TempMaxPanic2 As Double
+        Dim TempMinCelsius As Double
+        Dim TempMaxCelsius As Double
+        Dim TempMinFahrenheit As Double
+        Dim TempMaxFahrenheit As Double
 
         For iColm As Integer = 0 To _dt.Rows.Count - 1
             Dim strColumnName As String = _dt.Rows(iColm).Item("COLOUNMNAME").ToString()
@@ -461,38 +459,38 @@ Public Class NS_VitalsNsNew
                     _dt.Rows(iColm).Item("NORMALMAX") = _dtPatVitals.Rows(0).Item("TEMP_NORM_MAX").ToString()
                     _dt.Rows(iColm).Item("UNIT") = IIf(_dtoClsHospitalSettings.DefaultUnitOfTemp = "F", "<sup>o</sup>F", "<sup>o</sup>C")
 
-                    TempMinPanic = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MIN"))
-                    TempMaxPanic = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MAX"))
+                    TempMinCelsius = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MIN"))
+                    TempMaxCelsius = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MAX"))
 
-                    If (TempMinPanic > 0) Then
-                        TempMinPanic2 = (TempMinPanic * 9 / 5) + 32
+                    If (TempMinCelsius > 0) Then
+                        TempMinFahrenheit = (TempMinCelsius * 9 / 5) + 32
                     End If
 
-                    If (TempMaxPanic > 0) Then
-                        TempMaxPanic2 = (TempMaxPanic * 9 / 5) + 32
+                    If (TempMaxCelsius > 0) Then
+                        TempMaxFahrenheit = (TempMaxCelsius * 9 / 5) + 32
                     End If
 
-                    _dt.Rows(iColm).Item("NORMALMIN2") = Val(TempMinPanic2).ToString()
-                    _dt.Rows(iColm).Item("NORMALMAX2") = Val(TempMaxPanic2).ToString()
+                    _dt.Rows(iColm).Item("NORMALMIN2") = Val(TempMinFahrenheit).ToString()
+                    _dt.Rows(iColm).Item("NORMALMAX2") = Val(TempMaxFahrenheit).ToString()
                     _dt.Rows(iColm).Item("UNIT2") = "<sup>o</sup>F"
                 Else
                     _dt.Rows(iColm).Item("NORMALMIN2") = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MIN"))
                     _dt.Rows(iColm).Item("NORMALMAX2") = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MAX"))
                     _dt.Rows(iColm).Item("UNIT2") = "<sup>o</sup>F"
 
-                    TempMinPanic1 = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MIN"))
-                    TempMaxPanic1 = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MAX"))
+                    TempMinFahrenheit = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MIN"))
+                    TempMaxFahrenheit = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MAX"))
 
-                    If (TempMinPanic1 > 0) Then
-                        TempMinPanic = Math.Round(((TempMinPanic1 - 32) / 1.8), 2)
+                    If (TempMinFahrenheit > 0) Then
+                        TempMinCelsius = Math.Round(((TempMinFahrenheit - 32) / 1.8), 2)
                     End If
 
-                    If (TempMaxPanic1 > 0) Then
-                        TempMaxPanic = Math.Round(((TempMaxPanic1 - 32) / 1.8), 2)
+                    If (TempMaxFahrenheit > 0) Then
+                        TempMaxCelsius = Math.Round(((TempMaxFahrenheit - 32) / 1.8), 2)
                     End If
 
-                    _dt.Rows(iColm).Item("NORMALMIN") = (Val(TempMinPanic)).ToString()
-                    _dt.Rows(iColm).Item("NORMALMAX") = (Val(TempMaxPanic)).ToString()
+                    _dt.Rows(iColm).Item("NORMALMIN") = (Val(TempMinCelsius)).ToString()
+                    _dt.Rows(iColm).Item("NORMALMAX") = (Val(TempMaxCelsius)).ToString()
                     _dt.Rows(iColm).Item("UNIT") = "<sup>o</sup>C"
                 End If
             ElseIf strColumnName = "VTN_PULSE" Then
