@@ -59,7 +59,6 @@ Public Class NS_VitalsNsNew
         Dim _settingsBll As New Cylaza.Sysatro.CAS.Domain.SettingsBLL
         Dim _doctorBll As New Cylaza.Sysatro.CAS.Domain.DoctorBLL
         Dim _doctSettingDTO As New Cylaza.Sysatro.CAS.Core.DoctorSettingsDto
-        Dim _strLastCapturedValue As String
         Dim DoctorDept As String = ""
         Dim _IpVitalBll As New Cylaza.Sysatro.CAS.Domain.IPVitalSignsBLL
         Dim _displayAll As String = ""
@@ -67,7 +66,6 @@ Public Class NS_VitalsNsNew
         Dim _defaultList As String = ""
         Dim _strLCFDateTime As String
         Dim _arr As String()
-        Dim _QryString As String
         Dim myDate As Date = Date.Today
         _strLCFDateTime = myDate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
 
@@ -191,7 +189,6 @@ Public Class NS_VitalsNsNew
                     _DtvitalsRow("ENTVALUE_1") = rowListSbp(0).Item("VITALVALUE").ToString
                     _DtvitalsRow("ENTVALUEDBP_1") = rowListDbp(0).Item("VITALVALUE").ToString
 
-                    _QryString = Session.Item("HospitalTime")
                     If rowListSbp(0).Item("VTD_DATE") >= DateTime.Now.AddHours(-(Session.Item("HospitalTime"))) Then
 
                         _DtvitalsRow("EDITABLE_1") = "Y"
@@ -285,7 +282,6 @@ Public Class NS_VitalsNsNew
 
                     _DtvitalsRow("ENTVALUE_1") = rowListSbp(0).Item("VITALVALUE").ToString
 
-                    _strLastCapturedValue = Session.Item("HospitalTime")
 
                     If rowListSbp(0).Item("VTD_DATE") >= DateTime.Now.AddHours(-(Session.Item("HospitalTime"))) Then
 
@@ -1207,7 +1203,6 @@ Public Class NS_VitalsNsNew
                         End If
                     End If
                 Else
-                    Dim _valuePanic1 As String = CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value
                     If IsDBNull(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                         If ((Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Then
                             CType(e.Item.FindControl("tdValue1"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
