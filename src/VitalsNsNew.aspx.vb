@@ -793,7 +793,7 @@ Public Class NS_VitalsNsNew
             Dim IsHeight As Boolean = False
             Dim IsWeight As Boolean = False
             Dim IsEtCo2 As Boolean = False
-            Dim IsCve As Boolean = False
+            Dim IsCvp As Boolean = False
             Dim IsPco2 As Boolean = False
             Dim IsBmi As Boolean = False
             Dim IsSaO2 As Boolean = False
@@ -869,7 +869,7 @@ Public Class NS_VitalsNsNew
                     ElseIf _ColumnName = "VTN_CVP" Then
                         _stCvp = "<dataset seriesName='CVP (mm/H₂O)' color='8A2BE2'>"
                         _strCondition = _strCondition + "CVP<>0 or "
-                        IsCve = True
+                        IsCvp = True
                     ElseIf _ColumnName = "VTN_PH" Then
                         _stPh = "<dataset seriesName='pH' color='#b7b707'>"
                         _strCondition = _strCondition + "PH<>0 or "
@@ -954,7 +954,7 @@ Public Class NS_VitalsNsNew
                         _stHco3 = _stHco3 & "<set value='" & IIf(_row.Item("HCO3") > 0, _row.Item("HCO3"), "") & "' /> "
                     End If
 
-                    If (IsCve) Then
+                    If (IsCvp) Then
                         _stCvp = _stCvp & "<set value='" & IIf(_row.Item("CVP") > 0, _row.Item("CVP"), "") & "' /> "
                     End If
 
@@ -1032,7 +1032,7 @@ Public Class NS_VitalsNsNew
                     _stHco3 = _stHco3 & "</dataset>"
                 End If
 
-                If (IsCve) Then
+                If (IsCvp) Then
                     _stCvp = _stCvp & "</dataset>"
                 End If
                 If (IsPH) Then
