@@ -466,8 +466,8 @@ Public Class NS_VitalsNsNew
                         TempMaxFahrenheit = (TempMaxCelsius * 9 / 5) + 32
                     End If
 
-                    _dt.Rows(iColm).Item("NORMALMIN2") = Val(TempMinFahrenheit).ToString()
-                    _dt.Rows(iColm).Item("NORMALMAX2") = Val(TempMaxFahrenheit).ToString()
+                    _dt.Rows(iColm).Item("NORMALMIN2") = TempMinFahrenheit.ToString()
+                    _dt.Rows(iColm).Item("NORMALMAX2") = TempMaxFahrenheit.ToString()
                     _dt.Rows(iColm).Item("UNIT2") = "<sup>o</sup>F"
                 Else
                     _dt.Rows(iColm).Item("NORMALMIN2") = Val(_dtPatVitals.Rows(0).Item("TEMP_NORM_MIN"))
@@ -485,8 +485,8 @@ Public Class NS_VitalsNsNew
                         TempMaxCelsius = Math.Round(((TempMaxFahrenheit - 32) / 1.8), 2)
                     End If
 
-                    _dt.Rows(iColm).Item("NORMALMIN") = (Val(TempMinCelsius)).ToString()
-                    _dt.Rows(iColm).Item("NORMALMAX") = (Val(TempMaxCelsius)).ToString()
+                    _dt.Rows(iColm).Item("NORMALMIN") = TempMinCelsius.ToString()
+                    _dt.Rows(iColm).Item("NORMALMAX") = TempMaxCelsius.ToString()
                     _dt.Rows(iColm).Item("UNIT") = "<sup>o</sup>C"
                 End If
             ElseIf strColumnName = "VTN_PULSE" Then
@@ -1186,13 +1186,13 @@ Public Class NS_VitalsNsNew
 
                 If (CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_SBP" Or CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_DBP") Then
                     Dim _valPanic1 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                         _valPanic1 = 1
                     Else
                         _valPanic1 = 0
                     End If
                     Dim _valDBPPanic1 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
                         _valDBPPanic1 = 1
                     Else
                         _valDBPPanic1 = 0
@@ -1203,7 +1203,7 @@ Public Class NS_VitalsNsNew
                         End If
                     End If
                 Else
-                    If IsDBNull(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                         If ((Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue1"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Then
                             CType(e.Item.FindControl("tdValue1"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                         End If
@@ -1212,13 +1212,13 @@ Public Class NS_VitalsNsNew
 
                 If (CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_SBP") Or CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_DBP" Then
                     Dim _valPanic2 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                         _valPanic2 = 1
                     Else
                         _valPanic2 = 0
                     End If
                     Dim _valDBPPanic2 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
                         _valDBPPanic2 = 1
                     Else
                         _valDBPPanic2 = 0
@@ -1228,7 +1228,7 @@ Public Class NS_VitalsNsNew
                             CType(e.Item.FindControl("tdValue2"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                         End If
                     End If
-                ElseIf IsDBNull(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                ElseIf IsDBNull(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                     If ((Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue2"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Then
                         CType(e.Item.FindControl("tdValue2"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                     End If
@@ -1237,13 +1237,13 @@ Public Class NS_VitalsNsNew
 
                 If (CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_SBP") Or CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_DBP" Then
                     Dim _valPanic3 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                         _valPanic3 = 1
                     Else
                         _valPanic3 = 0
                     End If
                     Dim _valDBPPanic3 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
                         _valDBPPanic3 = 1
                     Else
                         _valDBPPanic3 = 0
@@ -1253,7 +1253,7 @@ Public Class NS_VitalsNsNew
                             CType(e.Item.FindControl("tdValue3"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                         End If
                     End If
-                ElseIf IsDBNull(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                ElseIf IsDBNull(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                     If ((Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue3"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Then
                         CType(e.Item.FindControl("tdValue3"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                     End If
@@ -1262,14 +1262,14 @@ Public Class NS_VitalsNsNew
 
                 If (CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_SBP") Or CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_DBP" Then
                     Dim _valPanic4 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                         _valPanic4 = 1
                     Else
                         _valPanic4 = 0
                     End If
 
                     Dim _valDBPPanic4 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
                         _valDBPPanic4 = 1
                     Else
                         _valDBPPanic4 = 0
@@ -1279,7 +1279,7 @@ Public Class NS_VitalsNsNew
                             CType(e.Item.FindControl("tdValue4"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                         End If
                     End If
-                ElseIf IsDBNull(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                ElseIf IsDBNull(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                     If ((Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue4"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Then
                         CType(e.Item.FindControl("tdValue4"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                     End If
@@ -1287,13 +1287,13 @@ Public Class NS_VitalsNsNew
 
                 If (CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_SBP") Or CType(e.Item.FindControl("hidColumnName"), System.Web.UI.HtmlControls.HtmlInputHidden).Value = "VTN_DBP" Then
                     Dim _valPanic5 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                         _valPanic5 = 1
                     Else
                         _valPanic5 = 0
                     End If
                     Dim _valDBPPanic5 As Integer
-                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
+                    If IsDBNull(CType(e.Item.FindControl("hdnDBPValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnDBPValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strDBPMinColor) > 0) AndAlso (Val(_strDBPMaxColor) > 0) Then
                         _valDBPPanic5 = 1
                     Else
                         _valDBPPanic5 = 0
@@ -1304,7 +1304,7 @@ Public Class NS_VitalsNsNew
                         End If
                     End If
 
-                ElseIf IsDBNull(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(0)) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
+                ElseIf IsDBNull(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) = False AndAlso (Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > 0) AndAlso (Val(_strMinColor) > 0) AndAlso (Val(_strMaxColor) > 0) Then
                     If ((Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) < Val(_strMinColor)) Or (Val(CType(e.Item.FindControl("hdnValue5"), System.Web.UI.HtmlControls.HtmlInputHidden).Value) > Val(_strMaxColor))) Then
                         CType(e.Item.FindControl("tdValue5"), System.Web.UI.HtmlControls.HtmlTableCell).Style.Add("color", "red")
                     End If
