@@ -651,13 +651,13 @@ Public Class NS_VitalsNsNew
         Dim _genFun As New GenFunction
         Try
             _nmInfoDto.VitalDate = Nothing
-            If paramData("_ChkDateTimeNow").Trim().ToString() = "N" Then
+            If paramData("_ChkDateTimeNow").Trim() = "N" Then
                 Dim _dtDate As DateTime
-                If Not _genFun.ConvertToDate(paramData("_VitalDate").ToString().Trim(), _dtDate, "dd/MM/yyyy hh:mm tt") Then
+                If Not _genFun.ConvertToDate(paramData("_VitalDate").Trim(), _dtDate, "dd/MM/yyyy hh:mm tt") Then
                     Throw (New Exception("Date Format is not Valid "))
                 End If
                 _nmInfoDto.VitalDate = _dtDate
-                Dim _dtHospitalTime As DateTime = DateTime.Now.AddHours(-(Val(paramData("_HospTime").Trim().ToString)))
+                Dim _dtHospitalTime As DateTime = DateTime.Now.AddHours(-(Val(paramData("_HospTime").Trim())))
                 If _dtDate <= _dtHospitalTime Then 'Vital Entry is blocked for the date.
                     Throw (New Exception("Vital Entry is blocked for the selected date"))
                 End If
@@ -667,44 +667,44 @@ Public Class NS_VitalsNsNew
             End If
 
 
-            _nmInfoDto.Temperatue = Val(paramData("VTN_TEMPRATURE").Trim().ToString())
-            _nmInfoDto.Pulse = Val(paramData("VTN_PULSE").Trim().ToString())
-            _nmInfoDto.Respiration = Val(paramData("VTN_RESPIRATION").Trim().ToString())
-            _nmInfoDto.SBP = Val(paramData("VTN_SBP").Trim().ToString())
-            _nmInfoDto.DBP = Val(paramData("VTN_DBP").Trim().ToString())
-            _nmInfoDto.SPO2 = Val(paramData("VTN_SPO2").Trim().ToString())
-            _nmInfoDto.Weight = Val(paramData("VTN_WEIGHT").Trim().ToString())
-            _nmInfoDto.Height = Val(paramData("VTN_HEIGHT").Trim().ToString())
-            _nmInfoDto.BMI = Val(paramData("VTN_BMI").Trim().ToString())
-            _nmInfoDto.ETCO2 = Val(paramData("VTN_AO2SN").Trim().ToString())
-            _nmInfoDto.PCO2 = Val(paramData("VTN_PCO2").Trim().ToString())
-            _nmInfoDto.HCO3 = Val(paramData("VTN_BO2").Trim().ToString())
-            _nmInfoDto.CVP = Val(paramData("VTN_CVP").Trim().ToString())
-            _nmInfoDto.pH = Val(paramData("VTN_PH").Trim().ToString())
-            _nmInfoDto.FHS = Val(paramData("VTN_FHS").Trim().ToString())
-            _nmInfoDto.HeadCircumference = Val(paramData("VTN_HC").Trim().ToString())
-            _nmInfoDto.ApgarScore = Val(paramData("VTN_APGAR").Trim().ToString())
-            _nmInfoDto.AbdominalGirth = Val(paramData("VTN_ABDOMGIRTH").Trim().ToString())
-            _nmInfoDto.BowelWash = paramData("VTC_BOWELWASH").Trim().ToString()
+            _nmInfoDto.Temperatue = Val(paramData("VTN_TEMPRATURE").Trim())
+            _nmInfoDto.Pulse = Val(paramData("VTN_PULSE").Trim())
+            _nmInfoDto.Respiration = Val(paramData("VTN_RESPIRATION").Trim())
+            _nmInfoDto.SBP = Val(paramData("VTN_SBP").Trim())
+            _nmInfoDto.DBP = Val(paramData("VTN_DBP").Trim())
+            _nmInfoDto.SPO2 = Val(paramData("VTN_SPO2").Trim())
+            _nmInfoDto.Weight = Val(paramData("VTN_WEIGHT").Trim())
+            _nmInfoDto.Height = Val(paramData("VTN_HEIGHT").Trim())
+            _nmInfoDto.BMI = Val(paramData("VTN_BMI").Trim())
+            _nmInfoDto.ETCO2 = Val(paramData("VTN_AO2SN").Trim())
+            _nmInfoDto.PCO2 = Val(paramData("VTN_PCO2").Trim())
+            _nmInfoDto.HCO3 = Val(paramData("VTN_BO2").Trim())
+            _nmInfoDto.CVP = Val(paramData("VTN_CVP").Trim())
+            _nmInfoDto.pH = Val(paramData("VTN_PH").Trim())
+            _nmInfoDto.FHS = Val(paramData("VTN_FHS").Trim())
+            _nmInfoDto.HeadCircumference = Val(paramData("VTN_HC").Trim())
+            _nmInfoDto.ApgarScore = Val(paramData("VTN_APGAR").Trim())
+            _nmInfoDto.AbdominalGirth = Val(paramData("VTN_ABDOMGIRTH").Trim())
+            _nmInfoDto.BowelWash = paramData("VTC_BOWELWASH").Trim()
 
 
-            _nmInfoDto.DataFrom = paramData("_ReqFrom").Trim().ToString()
-            _nmInfoDto.IpNo = paramData("_Ipno").Trim().ToString()
-            _nmInfoDto.DoCode = paramData("_DoCode").Trim().ToString()
+            _nmInfoDto.DataFrom = paramData("_ReqFrom").Trim()
+            _nmInfoDto.IpNo = paramData("_Ipno").Trim()
+            _nmInfoDto.DoCode = paramData("_DoCode").Trim()
             _nmInfoDto.UserCode = Convert.ToString(System.Web.HttpContext.Current.Session("UserCode"))
             If _nmInfoDto.UserCode = "" Then Throw (New Exception("Session has expired"))
-            _nmInfoDto.MultiHospitalCode = paramData("_MhCode").Trim().ToString()
+            _nmInfoDto.MultiHospitalCode = paramData("_MhCode").Trim()
             _nmInfoDto.sZeroValue = paramData("zerovalue")
 
-            If paramData("_Mode").Trim().ToString() = "E" Then
-                If _IpVitalBll.SaveNSVitalSigns(_nmInfoDto, paramData("_Sslno").Trim().ToString(), paramData("VTC_VITALFROM").Trim().ToString()) Then
+            If paramData("_Mode").Trim() = "E" Then
+                If _IpVitalBll.SaveNSVitalSigns(_nmInfoDto, paramData("_Sslno").Trim(), paramData("VTC_VITALFROM").Trim()) Then
                     _dictReturn.Add("STATUS", "1")
                 Else
                     _dictReturn.Add("STATUS", "0")
                 End If
 
             Else
-                If _IpVitalBll.SaveNSVitalSigns(_nmInfoDto, "", paramData("VTC_VITALFROM").Trim().ToString()) Then
+                If _IpVitalBll.SaveNSVitalSigns(_nmInfoDto, "", paramData("VTC_VITALFROM").Trim()) Then
                     _dictReturn.Add("STATUS", "1")
                 Else
                     _dictReturn.Add("STATUS", "0")
